@@ -16,7 +16,7 @@ namespace XamMenu2010
         // メモ：アプリケーションの起動用エントリポイント(つまりMain)は必ずSTAでなければいけません
         // この属性を付与しないとフォーム(OLE)がクリップボードにアクセスできません
         [STAThread]
-        public static void main()
+        public static void Main()
         {
             string[] argv = Environment.GetCommandLineArgs();
             // The "Global\" prefix makes the mutex name visible across all user sessions, not only
