@@ -24,6 +24,14 @@ Public Class frmRebuildDB
     ''' close request, such as Alt+F4.
     ''' </summary>
     Private bFinished As Boolean = False
+
+    ''' <summary>
+    ''' 年度ごとの選択状態（科目DBのYearSelectの[Select]）
+    ''' </summary>
+    Private Structure EnabledYear
+        Public b2010 As Boolean
+    End Structure
+    Private pv_strctEnabled As EnabledYear
 #End Region
 
 #Region "システムメニューのCLOSE削除"
@@ -134,5 +142,28 @@ Public Class frmRebuildDB
 
 
     End Sub
+
+    '**************************************************
+    ' 処理概要  ：年度の選択状態取得
+    ' 返値      ：True=取得できた、False=取得できなかった
+    ' 機能説明  ：科目DBのYearSelectから2010年度の[Select]を pv_strctEnabled に設定する
+    ' 備考      ：
+    '**************************************************
+    Private Function SetYear_Of_Enabled() As Boolean
+        Dim conDB As New OleDb.OleDbConnection
+        Dim dsYearSelect As New DataSet
+
+        Try
+            conDB.ConnectionString = CreateDBConnStr()
+            Dim daYearSelect As New OleDb.OleDbDataAdapter("SELECT Year, [Select] FROM YearSelect", conDB)
+            daYearSelect.Fill(dsYearSelect, "t_YearSelect")
+            For Each drYear As DataRow In dsYearSelect.Tables("t_YearSelect").Select("Year = 2010")
+                pv_strctEnabled.b2010 = CBool(drYear("Select"))
+            Next
+            Return True
+        Catch ex As Exception
+            Return False
+        End Try
+    End Function
 #End Region
 End Class
