@@ -66,13 +66,9 @@ Public Class RebuildTests
         Throw New TimeoutException()
     End Function
 
-    Private Function WaitFor(Of T As Class)(ByVal fnRead As Func(Of T)) As T
-        Return Poll(Function() CType(pv_frmLauncher.Invoke(fnRead), T))
-    End Function
-
     Private Function RebuildDialog(ByVal sButtonText As String) As frmRebuildMain
-        Return WaitFor(Function() Application.OpenForms.OfType(Of frmRebuildMain)() _
-                           .FirstOrDefault(Function(f) f.btnStop.Enabled AndAlso f.btnStop.Text = sButtonText))
+        Return Poll(Function() CType(pv_frmLauncher.Invoke(Function() Application.OpenForms.OfType(Of frmRebuildMain)() _
+                        .FirstOrDefault(Function(f) f.btnStop.Enabled AndAlso f.btnStop.Text = sButtonText)), frmRebuildMain))
     End Function
 
     ''' <summary>
