@@ -13,16 +13,16 @@ Imports Microsoft.Data.Sqlite
 Namespace Global.System.Data.OleDb
 
     Public Class OleDbConnection
-        Friend pv_conSqlite As SqliteConnection
+        Friend conSqlite As SqliteConnection
 
         Public Property ConnectionString As String = ""
 
         Public ReadOnly Property State As ConnectionState
             Get
-                If pv_conSqlite Is Nothing Then
+                If conSqlite Is Nothing Then
                     Return ConnectionState.Closed
                 End If
-                Return pv_conSqlite.State
+                Return conSqlite.State
             End Get
         End Property
 
@@ -35,30 +35,30 @@ Namespace Global.System.Data.OleDb
                 .DataSource = CStr(csbJet("Data Source")).Replace("\"c, IO.Path.DirectorySeparatorChar),
                 .Mode = SqliteOpenMode.ReadWrite,
                 .Pooling = False}
-            pv_conSqlite = New SqliteConnection(csbSqlite.ToString())
-            pv_conSqlite.Open()
+            conSqlite = New SqliteConnection(csbSqlite.ToString())
+            conSqlite.Open()
         End Sub
 
         Public Sub Close()
-            If pv_conSqlite IsNot Nothing Then
-                pv_conSqlite.Dispose()
-                pv_conSqlite = Nothing
+            If conSqlite IsNot Nothing Then
+                conSqlite.Dispose()
+                conSqlite = Nothing
             End If
         End Sub
     End Class
 
     Public Class OleDbParameterCollection
-        Friend ReadOnly pv_oValues As New Collections.Generic.List(Of Object)
+        Friend ReadOnly oValues As New Collections.Generic.List(Of Object)
 
         Public Sub Clear()
-            pv_oValues.Clear()
+            oValues.Clear()
         End Sub
 
         ''' <summary>
         ''' OLE DB binds by position, so only the value is kept.
         ''' </summary>
         Public Sub AddWithValue(ByVal sName As String, ByVal oValue As Object)
-            pv_oValues.Add(oValue)
+            oValues.Add(oValue)
         End Sub
     End Class
 
@@ -77,13 +77,13 @@ Namespace Global.System.Data.OleDb
         ''' Replaces the n-th ? with @pn and binds the n-th parameter to it.
         ''' </summary>
         Friend Function CreateSqliteCommand() As SqliteCommand
-            Dim cmdSqlite As SqliteCommand = Connection.pv_conSqlite.CreateCommand()
+            Dim cmdSqlite As SqliteCommand = Connection.conSqlite.CreateCommand()
             Dim sParts() As String = CommandText.Split("?"c)
 
             cmdSqlite.CommandText = sParts(0)
             For i As Integer = 1 To sParts.Length - 1
                 cmdSqlite.CommandText &= "@p" & i & sParts(i)
-                cmdSqlite.Parameters.AddWithValue("@p" & i, Parameters.pv_oValues(i - 1))
+                cmdSqlite.Parameters.AddWithValue("@p" & i, Parameters.oValues(i - 1))
             Next
             Return cmdSqlite
         End Function
