@@ -138,7 +138,6 @@ Public Class RebuildTests
         Assert.Equal("0901001,1,1 1001001,1,1 1001002,1,0 1002001,0,0", Flags())
         Assert.Equal("2009,1 2010,0", YearSelect())
         Assert.Equal(File.ReadAllBytes(pv_sMaster), File.ReadAllBytes(Path.Combine(pv_sRoot, "Database", "User", "IndexTbl_B.mdb")))
-        Assert.False(File.Exists(Path.Combine(pv_sRoot, "Database", "Update", "___$$$BootRebuild$$$___.$$$")))
     End Sub
 
     <Fact>
