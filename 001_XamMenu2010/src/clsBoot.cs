@@ -28,7 +28,7 @@ namespace XamMenu2010
             {
                 mutexObject = new Mutex(false, strGlobalKey);
             }
-            catch (ApplicationException )
+            catch (Exception ex) when (ex is ApplicationException || ex is UnauthorizedAccessException)
             {
                  Interaction.MsgBox("Xam2010起動メニューは２つ同時には起動できません。",
                     MsgBoxStyle.Critical, "エラー");

@@ -105,7 +105,7 @@ Public Class clsBoot
             ' the mutex with a zero timeout and gives it straight back; failing to get it means
             ' another process holds it.
             wfcTempMutex = New Mutex(False, "Global\Xam2010" & pb_csSubjectCode)
-        Catch exApp As System.ApplicationException
+        Catch exApp As System.Exception When TypeOf exApp Is System.ApplicationException OrElse TypeOf exApp Is System.UnauthorizedAccessException
             MsgBox("Xam2010" & strctMySubject.sSubjectNameJP & "の起動中はデータベース再構築を行うことができません。", MsgBoxStyle.Critical, "エラー")
             Exit Sub
         End Try
@@ -120,7 +120,7 @@ Public Class clsBoot
         'Web更新中チェック
         Try
             wfcTempMutex = New Mutex(False, "Global\WebUpdate")
-        Catch exApp As System.ApplicationException
+        Catch exApp As System.Exception When TypeOf exApp Is System.ApplicationException OrElse TypeOf exApp Is System.UnauthorizedAccessException
             MsgBox("Webアップデートの起動中はデータベース再構築を行うことができません。", MsgBoxStyle.Critical, "エラー")
             Exit Sub
         End Try
@@ -136,7 +136,7 @@ Public Class clsBoot
         wsTempMutexID = "Global\Xam2010RebuildDB.exe"
         Try
             mutexObject = New Mutex(False, wsTempMutexID)
-        Catch exApp As System.ApplicationException
+        Catch exApp As System.Exception When TypeOf exApp Is System.ApplicationException OrElse TypeOf exApp Is System.UnauthorizedAccessException
             MsgBox("RebuildDB.exeは２つ同時には起動できません。", MsgBoxStyle.Critical, "エラー")
             Exit Sub
         End Try
