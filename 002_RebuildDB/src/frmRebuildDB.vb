@@ -108,6 +108,7 @@ Public Class frmRebuildDB
 
         oForm = New frmRebuildMain()
         oForm.ShowDialog()
+        oForm.Dispose()
         Me.Visible = True
         Application.DoEvents()
 
