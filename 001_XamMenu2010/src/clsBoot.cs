@@ -44,7 +44,7 @@ namespace XamMenu2010
                 // 1 means exactly one user value; with none or several, Tag stays unset.
                 if (1 == argv.GetUpperBound(0))
                 {
-                    frm.Tag = (Strings.Trim(argv[Information.UBound(argv, 1)]));
+                    frm.Tag = Strings.Trim(argv[Information.UBound(argv, 1)]);
                 }
                 frm.Visible = false;
                 Application.EnableVisualStyles();
