@@ -21,14 +21,13 @@ Public Class clsBoot
     <STAThread()> Public Shared Sub main()
         Dim csArgs() As String
         Dim wfcTempMutex As Mutex
-        Dim wsTempMutexID As String
         Dim wForm1 As frmRebuildDB
         Dim oSystemInfo As OperatingSystem
 
         '＊実行パラメータ１個
         '1:アプリケーションタイトルコード
 
-        csArgs = (Environment.GetCommandLineArgs)
+        csArgs = Environment.GetCommandLineArgs
 
         'OSの取得
         oSystemInfo = Environment.OSVersion
@@ -133,9 +132,8 @@ Public Class clsBoot
         wfcTempMutex.Close()
 
         'RebuildDB.exeは同時に１つのみ起動可能
-        wsTempMutexID = "Global\Xam2010RebuildDB.exe"
         Try
-            mutexObject = New Mutex(False, wsTempMutexID)
+            mutexObject = New Mutex(False, "Global\Xam2010RebuildDB.exe")
         Catch exApp As System.Exception When TypeOf exApp Is System.ApplicationException OrElse TypeOf exApp Is System.UnauthorizedAccessException
             MsgBox("RebuildDB.exeは２つ同時には起動できません。", MsgBoxStyle.Critical, "エラー")
             Exit Sub
