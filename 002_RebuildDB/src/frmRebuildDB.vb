@@ -114,10 +114,10 @@ Public Class frmRebuildDB
 
         ' Any other result code leaves the form open with Start still enabled.
         Select Case pb_nResultCode
-            Case 1 '入力データない
+            Case 1 '再構築終了
                 bFinished = True
                 Me.Close()
-            Case 3 '画像なし
+            Case 3 'エラー
                 btnGo.Enabled = False
         End Select
 

@@ -77,7 +77,7 @@ Public Class frmRebuildMain
         bRet = False
 
         Try
-            'マスター用DBが等とていられるDBへのパスを確認
+            'マスター用DBへのパスを設定
             pb_sIndexFilePath = strctMySubject.sDatabaseDir & IsAppendSeparator(strctMySubject.sDatabaseDir) & "IndexTbl_" & pb_csSubjectCode & ".mdb"
             'コネクション設定
             pv_conMaster.ConnectionString = CreateMasterDBConnStr()
